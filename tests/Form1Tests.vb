@@ -3,7 +3,7 @@ Imports System.Resources
 Imports Microsoft.Win32
 Imports Xunit
 
-' Drives the real Form1 on a registry of the test's own.
+' Drives the real Form1 on a registry of the test's own, as a user clicks it.
 Public Class Form1Tests
     Private Const Interfaces As String = "SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\Interfaces\"
     Private Const Network As String = "SYSTEM\CurrentControlSet\Control\Network\{4D36E972-E325-11CE-BFC1-08002BE10318}\"
@@ -33,6 +33,61 @@ Public Class Form1Tests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub OptimizeSetsOneOnTheSelectedInterfaceOnly()
+        Using form As New Form1()
+            form.Show()
+            Rows(form)("{static}").Selected = True
+            Assert.Equal({"OK"}, Press(form, "Button1"))
+            Assert.Equal(1, Frequency("{static}"))
+            Assert.Equal("1", Rows(form)("{static}").SubItems(2).Text)
+            Assert.Null(Frequency("{dhcp}"))
+            Assert.Equal(NotSet, Rows(form)("{dhcp}").SubItems(2).Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RestoreRemovesTheValueOfTheSelectedInterfaceOnly()
+        SetFrequency("{static}", 1)
+        SetFrequency("{dhcp}", 1)
+        Using form As New Form1()
+            form.Show()
+            Rows(form)("{static}").Selected = True
+            Assert.Equal({"OK"}, Press(form, "btnDelete"))
+            Assert.Null(Frequency("{static}"))
+            Assert.Equal(NotSet, Rows(form)("{static}").SubItems(2).Text)
+            Assert.Equal(1, Frequency("{dhcp}"))
+            Assert.Equal("1", Rows(form)("{dhcp}").SubItems(2).Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WithNothingSelectedEachButtonAsksBeforeActingOnAll()
+        Using form As New Form1()
+            form.Show()
+            Assert.Equal({"No"}, Press(form, "Button1", "No"))
+            AssertEveryInterface(form, Nothing, NotSet)
+            Assert.Equal({"Yes", "OK"}, Press(form, "Button1", "Yes"))
+            AssertEveryInterface(form, 1, "1")
+
+            DirectCast(form.Controls("ListView1"), ListView).SelectedItems.Clear()
+            Assert.Equal({"No"}, Press(form, "btnDelete", "No"))
+            AssertEveryInterface(form, 1, "1")
+            Assert.Equal({"Yes", "OK"}, Press(form, "btnDelete", "Yes"))
+            AssertEveryInterface(form, Nothing, NotSet)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASingleInterfaceIsSelectedSoOptimizeActsWithoutAsking()
+        Registry.LocalMachine.DeleteSubKeyTree(Interfaces & "{dhcp}")
+        Using form As New Form1()
+            form.Show()
+            Assert.Equal({"OK"}, Press(form, "Button1", "No"))
+            AssertEveryInterface(form, 1, "1")
+        End Using
+    End Sub
+
     Private Shared Sub AddInterface(guid As String, name As String, enableDhcp As Integer, ipName As String, ip As Object)
         Using key = Registry.LocalMachine.CreateSubKey(Interfaces & guid)
             key.SetValue("EnableDHCP", enableDhcp)
@@ -51,6 +106,12 @@ Public Class Form1Tests
         End Using
     End Sub
 
+    Private Shared Function Frequency(guid As String) As Object
+        Using key = Registry.LocalMachine.OpenSubKey(Interfaces & guid)
+            Return key.GetValue("TcpAckFrequency")
+        End Using
+    End Function
+
     ' The form's rows by their GUID column.
     Private Shared Function Rows(form As Form) As Dictionary(Of String, ListViewItem)
         Return DirectCast(form.Controls("ListView1"), ListView).Items.Cast(Of ListViewItem)().ToDictionary(Function(row) row.SubItems(3).Text)
@@ -58,5 +119,35 @@ Public Class Form1Tests
 
     Private Shared Function Texts(row As ListViewItem) As String()
         Return row.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(cell) cell.Text).ToArray()
+    End Function
+
+    Private Shared Sub AssertEveryInterface(form As Form, value As Object, text As String)
+        For Each row In Rows(form).Values
+            Assert.Equal(value, Frequency(row.SubItems(3).Text))
+            Assert.Equal(text, row.SubItems(2).Text)
+        Next
+    End Sub
+
+    ' Clicks the form's button; each message box it opens is answered with the given button, or
+    ' with OK where it has none such. Returns the texts of the buttons clicked.
+    Private Shared Function Press(form As Form, button As String, Optional answer As String = "OK") As String()
+        Dim clicked As New List(Of String)
+        Using timer As New Timer With {.Interval = 50}
+            AddHandler timer.Tick,
+                Sub()
+                    For Each dialog As Form In Application.OpenForms
+                        Dim buttons = dialog.Controls.OfType(Of Button)().ToList()
+                        Dim choice = If(buttons.Find(Function(b) b.Text = answer), buttons.Find(Function(b) b.Text = "OK"))
+                        If dialog IsNot form AndAlso dialog.Visible AndAlso choice IsNot Nothing Then
+                            clicked.Add(choice.Text)
+                            choice.PerformClick()
+                            Return
+                        End If
+                    Next
+                End Sub
+            timer.Start()
+            DirectCast(form.Controls(button), Button).PerformClick()
+        End Using
+        Return clicked.ToArray()
     End Function
 End Class
