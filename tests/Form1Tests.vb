@@ -39,10 +39,8 @@ Public Class Form1Tests
             form.Show()
             Rows(form)("{static}").Selected = True
             Assert.Equal({"OK"}, Press(form, "Button1"))
-            Assert.Equal(1, Frequency("{static}"))
-            Assert.Equal("1", Rows(form)("{static}").SubItems(2).Text)
-            Assert.Null(Frequency("{dhcp}"))
-            Assert.Equal(NotSet, Rows(form)("{dhcp}").SubItems(2).Text)
+            AssertInterface(Rows(form)("{static}"), 1, "1")
+            AssertInterface(Rows(form)("{dhcp}"), Nothing, NotSet)
         End Using
     End Sub
 
@@ -54,10 +52,8 @@ Public Class Form1Tests
             form.Show()
             Rows(form)("{static}").Selected = True
             Assert.Equal({"OK"}, Press(form, "btnDelete"))
-            Assert.Null(Frequency("{static}"))
-            Assert.Equal(NotSet, Rows(form)("{static}").SubItems(2).Text)
-            Assert.Equal(1, Frequency("{dhcp}"))
-            Assert.Equal("1", Rows(form)("{dhcp}").SubItems(2).Text)
+            AssertInterface(Rows(form)("{static}"), Nothing, NotSet)
+            AssertInterface(Rows(form)("{dhcp}"), 1, "1")
         End Using
     End Sub
 
@@ -123,9 +119,14 @@ Public Class Form1Tests
 
     Private Shared Sub AssertEveryInterface(form As Form, value As Object, text As String)
         For Each row In Rows(form).Values
-            Assert.Equal(value, Frequency(row.SubItems(3).Text))
-            Assert.Equal(text, row.SubItems(2).Text)
+            AssertInterface(row, value, text)
         Next
+    End Sub
+
+    ' The row's interface has the value in the registry and the text in its TcpAckFrequency column.
+    Private Shared Sub AssertInterface(row As ListViewItem, value As Object, text As String)
+        Assert.Equal(value, Frequency(row.SubItems(3).Text))
+        Assert.Equal(text, row.SubItems(2).Text)
     End Sub
 
     ' Clicks the form's button; each message box it opens is answered with the given button, or
