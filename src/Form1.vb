@@ -9,12 +9,12 @@ Public Class Form1
 
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
         Dim interfaceName As String = ""
-        Dim macAdapterNames() As String
-        Dim macAdapterName As Object
+        Dim adapterGuids() As String
+        Dim adapterGuid As Object
         Dim iKey As Microsoft.Win32.RegistryKey
         Dim subKeys() As String
-        Dim nicMacID As Object
-        Dim nicGUID As Object
+        Dim connectionName As Object
+        Dim classGuid As Object
         Dim nicKey As String
         Dim lvItem As New ListViewItem
         Dim key As Microsoft.Win32.RegistryKey
@@ -28,10 +28,10 @@ Public Class Form1
 
         key = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\Interfaces", False)
         'サブキーの名前を配列で取得する
-        macAdapterNames = key.GetSubKeyNames()
+        adapterGuids = key.GetSubKeyNames()
         '指定されたサブキーを開く
-        For Each macAdapterName In macAdapterNames
-            iKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\Interfaces\" & macAdapterName, False)
+        For Each adapterGuid In adapterGuids
+            iKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\Interfaces\" & adapterGuid, False)
 
 
             'その他の値を取得する
@@ -84,26 +84,26 @@ Public Class Form1
                 'keyを閉じる
                 networkKey.Close()
             End If
-            For Each nicGUID In subKeys
+            For Each classGuid In subKeys
                 ' The Connection key sits under a class subkey of Control\Network and is named by
                 ' the adapter GUID; its Name value is the connection name shown to the user.
-                nicKey = "SYSTEM\CurrentControlSet\Control\Network\" & nicGUID & "\" & macAdapterName & "\Connection"
+                nicKey = "SYSTEM\CurrentControlSet\Control\Network\" & classGuid & "\" & adapterGuid & "\Connection"
                 iKey = Registry.LocalMachine.OpenSubKey(nicKey, False)
                 If Not IsNothing(iKey) Then
-                    nicMacID = DirectCast(iKey.GetValue("Name"), String)
+                    connectionName = DirectCast(iKey.GetValue("Name"), String)
                     'keyを閉じる
                     iKey.Close()
                 Else
-                    nicMacID = ""
+                    connectionName = ""
                 End If
 
-                If nicMacID <> "" Then
+                If connectionName <> "" Then
                     '画面に表示を行う。
                     lvItem = New ListViewItem
-                    lvItem.Text = CStr(nicMacID)
+                    lvItem.Text = CStr(connectionName)
                     lvItem.SubItems.Add(ipString)
                     lvItem.SubItems.Add(TcpAckFrequency)
-                    lvItem.SubItems.Add(macAdapterName)
+                    lvItem.SubItems.Add(adapterGuid)
 
                     Me.ListView1.Items.Add(lvItem)
                     ' Only the first class subkey with a non-empty name is used, so each adapter
