@@ -8,7 +8,6 @@ Public Class Form1
         InitializeComponent()
 
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
-        Dim interfaceName As String = ""
         Dim adapterGuids() As String
         Dim adapterGuid As Object
         Dim iKey As Microsoft.Win32.RegistryKey
@@ -152,7 +151,7 @@ Public Class Form1
             ' rights.
             regKey.SetValue("TcpAckFrequency", 1)
             regKey.Close()
-            Me.ListView1.SelectedItems(lineNo).SubItems.Item(2).Text = CStr(1)
+            Me.ListView1.SelectedItems(lineNo).SubItems.Item(2).Text = "1"
         Next
 
         MsgBox(My.Resources.strComplete & vbCrLf & My.Resources.strReboot)
